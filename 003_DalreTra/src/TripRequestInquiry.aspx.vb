@@ -114,6 +114,7 @@ Public Class TripRequestInquiry
             IntTripNum = tr.InternalTripNumber
             TripCat = tr.TripCategory
             Grade = tr.Grade
+            RequestorEmail = tr.RequestorEmail
 
             pnlResult.Visible = True
         End If
