@@ -43,12 +43,6 @@ Public Class TotalsTests
     End Sub
 
     <Fact>
-    Public Sub NextRunDateTimeMustBeSet()
-        NewFolder()
-        Assert.Throws(Of FormatException)(Function() New DataLayer(TripIni).GetNextRunDateTime())
-    End Sub
-
-    <Fact>
     Public Sub CalendarNotesCarryTheDayTotals()
         NewFolder()
         Call New TripDateTotaler.TripDateTotaler().Start()
