@@ -3,7 +3,7 @@
 -- Sample totals that DataLayer.Calculate gives (day +1 to +3; day +4 is TripSchl.sql's request):
 --   +1 booked: trip 1 with two assigned vehicles (2), trip 2 with none (1): day 3, BUS 2
 --   +2 unassigned: trip 4 BUS High 90 riders (2, rounded up), trip 5 VAN NUMTYPE override (3): day 5
---   +3 unassigned: trip 6 BUS medium 130 riders less one VAN alternate (2 + 1), trip 7 no capacity (0): day 3
+--   +3 unassigned: trip 6 VAN medium 20 riders, all in its one BUS alternate (0 + 1), trip 7 no capacity (0): day 1
 CREATE TABLE TRIPS (TRIPNUM INTEGER PRIMARY KEY, ASSIGNED BOOLEAN, CANCELED BOOLEAN, SCHEDULE TEXT, TYPE TEXT,
     CAPACITY TEXT, NUMSTUDENTS INTEGER, NUMADULTS INTEGER, ADDLTYPE TEXT, NUMADDL INTEGER, NUMTYPE INTEGER,
     CALCNUMDRIVERS BOOLEAN);
@@ -28,7 +28,7 @@ INSERT INTO TRIPS VALUES (2, 1, 0, 'Athletics', 'BUS', NULL, 0, 0, NULL, 0, NULL
 INSERT INTO TRIPS VALUES (3, 1, 1, 'Field Trip', 'BUS', NULL, 0, 0, NULL, 0, NULL, 1);
 INSERT INTO TRIPS VALUES (4, 0, 0, 'Field Trip', 'BUS', 'High', 80, 10, NULL, 0, NULL, 1);
 INSERT INTO TRIPS VALUES (5, 0, 0, 'Athletics', 'VAN', 'Low', 5, 1, NULL, 0, 3, 0);
-INSERT INTO TRIPS VALUES (6, 0, 0, 'Field Trip', 'BUS', 'medium', 120, 10, 'VAN', 1, NULL, 1);
+INSERT INTO TRIPS VALUES (6, 0, 0, 'Field Trip', 'VAN', 'medium', 18, 2, 'BUS', 1, NULL, 1);
 INSERT INTO TRIPS VALUES (7, 0, 0, NULL, 'BUS', NULL, 20, 2, NULL, 0, NULL, 1);
 INSERT INTO TRIPEMPLOYEES VALUES (1, '101', 'Assigned'), (1, '102', 'Assigned'), (1, '201', 'Declined'), (3, '101', 'Assigned');
 INSERT INTO TRIPDATES SELECT TRIPNUM, datetime('now', 'localtime', 'start of day', CASE WHEN TRIPNUM < 4 THEN '+1 day'
@@ -38,7 +38,7 @@ INSERT INTO BIG_CALCALNOTES VALUES (datetime('now', 'localtime', 'start of day',
     'All schools closed for snow; trips may be cancelled.', 1);
 INSERT INTO BIG_CALCALNOTES VALUES (datetime('now', 'localtime', 'start of day', '+2 days'), 2, 'Early release',
     'Early release at 12:30.', 0);
-INSERT INTO BIG_CALCALNOTES VALUES (datetime('now', 'localtime', 'start of day', '+3 days'), 1, 'Band',
+INSERT INTO BIG_CALCALNOTES VALUES (datetime('now', 'localtime', 'start of day', '+3 days'), 1, 'Band & Choir',
     'Band festival at the stadium.', 0);
 INSERT INTO BIG_CALCALNOTES VALUES (datetime('now', 'localtime', 'start of month', '+1 month', '+14 days'), 2,
     'Board meeting', 'School board meeting; no evening trips.', 0);

@@ -75,6 +75,9 @@ Public Class DalreTraService
 #End Region
     Dim _nextRunDateTime As DateTime
     Dim _tot As DalreTra.TripDateTotaler.TripDateTotaler
+    ' Held by a tick for its whole run, so a tick that elapses during a run longer than the timer
+    ' interval waits for it and then finds the next run time already advanced.
+    Dim _runLock As New Object
 
     Protected Overrides Sub OnStart(ByVal args() As String)
         ' Add code here to start your service. This method should set things
@@ -109,23 +112,25 @@ Public Class DalreTraService
     ByVal e As System.Timers.ElapsedEventArgs) Handles Timer1.Elapsed
         ' If the job or the date fetch throws, the run time is not advanced, so the job is tried
         ' again on the next tick.
-        If DateTime.Now >= _nextRunDateTime Then
-            EventLog.WriteEntry("Calculating")
-            Try
-                _tot = New DalreTra.TripDateTotaler.TripDateTotaler()
-                _tot.Start()
-                _nextRunDateTime = CType(_tot.GetNextRunDate().ToString(), DateTime)
-            Catch ex As Exception
-                EventLog.WriteEntry(ex.ToString, EventLogEntryType.Error)
-            Finally
-                If _tot IsNot Nothing Then
-                    _tot.Dispose()
-                End If
+        SyncLock _runLock
+            If DateTime.Now >= _nextRunDateTime Then
+                EventLog.WriteEntry("Calculating")
+                Try
+                    _tot = New DalreTra.TripDateTotaler.TripDateTotaler()
+                    _tot.Start()
+                    _nextRunDateTime = CType(_tot.GetNextRunDate().ToString(), DateTime)
+                Catch ex As Exception
+                    EventLog.WriteEntry(ex.ToString, EventLogEntryType.Error)
+                Finally
+                    If _tot IsNot Nothing Then
+                        _tot.Dispose()
+                    End If
 
-                _tot = Nothing
+                    _tot = Nothing
 
-            End Try
-        End If
+                End Try
+            End If
+        End SyncLock
 
     End Sub
 End Class

@@ -274,7 +274,7 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
                         params(2) = New OleDbParameter("@vehType", vehicleType)
                         If _dbTotals.Exists("SELECT * FROM DAY_VEHICLETYPE_TOTAL_CALC WHERE " & _
                             "[Date]=#" & requestDate.ToShortDateString & "# AND VehType='" & QuoteSql(vehicleType) & "'") Then
-                            If Not IsDBNull(dataReader("CAPACITY")) AndAlso Not IsDBNull(dataReader("NUMSTUDENTS")) AndAlso _
+                            If Not IsDBNull(dataReader("NUMSTUDENTS")) AndAlso _
                                 Not IsDBNull(dataReader("NUMADULTS")) AndAlso Not IsDBNull(dataReader("NUMADDL")) Then
                                 _dbTotals.ExecuteNonQuery(CommandType.StoredProcedure, "procAddVehicleTypeToCalc", params)
                             End If
@@ -738,8 +738,8 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
                     alternateCapacityAvailable = 0
                 End If
 
-                ' With no riders, or no capacity known for the main type, no main vehicles are
-                ' counted, only the alternates.
+                ' With no riders, no capacity known for the main type, or the alternates carrying
+                ' every rider, no main vehicles are counted, only the alternates.
                 If total = 0 Then
                     numberOfVehicles = 0
                 ElseIf capacityAvailable = 0 Then
@@ -748,6 +748,9 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
                     numberOfVehicles = (total - (alternateCapacityAvailable * NumberOfAlternateVehicles)) / capacityAvailable
                     If numberOfVehicles - ((total - (alternateCapacityAvailable * NumberOfAlternateVehicles)) / capacityAvailable) < 0 Then
                         numberOfVehicles += 1
+                    End If
+                    If numberOfVehicles < 0 Then
+                        numberOfVehicles = 0
                     End If
                 End If
             Else
@@ -760,7 +763,7 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
             numberOfVehicles += NumberOfAlternateVehicles
 
         Catch ex As Exception
-
+            Throw
         End Try
 
         total = Nothing

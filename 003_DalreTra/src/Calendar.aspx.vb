@@ -65,8 +65,8 @@ Public Class Calendar
             "'; " & _
             "var args=window.showModalDialog(" & _
             "'CalendarDetail.aspx?" & _
-            "shortText=" & Server.HtmlEncode(note.ShortText).Replace("'", "\'") & "&" & _
-            "longText=" & Server.HtmlEncode(note.LongText).Replace("'", "\'") & _
+            "shortText=" & Server.UrlEncode(note.ShortText).Replace("'", "\'") & "&" & _
+            "longText=" & Server.UrlEncode(note.LongText).Replace("'", "\'") & _
             "', window, winSettings); return false;"
 
             Select Case note.Severity
@@ -115,7 +115,7 @@ Public Class Calendar
             row.VAlign = "Bottom"
             cell = New HtmlControls.HtmlTableCell
             cell.ColSpan = 3
-            cell.InnerHtml = "<a href="""" onclick=""" & js & """>" & Me.FormatShortText(note.ShortText) & "</a>"
+            cell.InnerHtml = "<a href="""" onclick=""" & js & """>" & Server.HtmlEncode(Me.FormatShortText(note.ShortText)) & "</a>"
             cell.Style.Add("font-size", "Smaller")
             cell.VAlign = "Bottom"
             row.Cells.Add(cell)

@@ -27,7 +27,7 @@ Public Class ServiceTests
             File.Move("TripSchl.mdb", "data/TripSchl.mdb")
             WaitFor(Function() Rows("DAY_TOTAL_LIVE").Length > 0, 45)
             Assert.Contains("Calculating", EventLog()(3))
-            Assert.Equal({"1 3", "2 5", "3 3", "4 1"}, Rows("DAY_TOTAL_LIVE"))
+            Assert.Equal({"1 3", "2 5", "3 1", "4 1"}, Rows("DAY_TOTAL_LIVE"))
         Finally
             Run("-c ""kill $(cat dalretra.lock)""").WaitForExit()
             Assert.True(service.WaitForExit(10000))

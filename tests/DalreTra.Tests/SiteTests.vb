@@ -52,8 +52,9 @@ Public Class SiteTests : Implements IClassFixture(Of SiteFixture)
     Public Sub CalendarShowsNotesWithTotalsAndNavigates()
         Dim page As String = SiteFixture.Get("Calendar.aspx")
         Assert.Matches("(?s)title=""Snow closure""[^>]*background-color:Tomato.*closed\.gif.*\+2"">3<.*" & _
-            "CalendarDetail\.aspx\?shortText=Snow closure&longText=All schools.*>Snow clos\.\.\.</a>", page)
-        Assert.Matches("title=""Band""[^>]*background-color:LightGreen", page)
+            "CalendarDetail\.aspx\?shortText=Snow\+closure&longText=All\+schools.*>Snow clos\.\.\.</a>", page)
+        Assert.Matches("(?s)title=""Band &amp; Choir""[^>]*background-color:LightGreen.*shortText=Band\+%26\+Choir&longText=Band\+.*" & _
+            ">Band &amp; Ch\.\.\.</a>", page)
 
         Dim nextMonth As String = Regex.Match(page, "__doPostBack\('Calendar1','(V\d+)'\)[^>]*>&gt;").Groups(1).Value
         page = SiteFixture.PostBack("Calendar.aspx", New NameValueCollection From {{"__EVENTTARGET", "Calendar1"}, {"__EVENTARGUMENT", nextMonth}})

@@ -2,7 +2,7 @@ Imports DalreTra.TripDateTotaler
 
 Public Class TotalsTests
 
-    Private ReadOnly DayTotals As String() = {"1 3", "2 5", "3 3", "4 1"}
+    Private ReadOnly DayTotals As String() = {"1 3", "2 5", "3 1", "4 1"}
 
     <Fact>
     Public Sub CalculateCountsEachSourceAndVehicleRuleAndSavesTheRun()
@@ -10,10 +10,10 @@ Public Class TotalsTests
         Dim totaler As New TripDateTotaler.TripDateTotaler()
         totaler.Start()
 
-        ' Day 1 booked trips, day 2 and 3 unassigned ones (calculated, NUMTYPE override, alternate,
-        ' no capacity), day 4 the pending request; see stubs/Trip.sql.
+        ' Day 1 booked trips, day 2 and 3 unassigned ones (calculated, NUMTYPE override, alternate
+        ' carrying every rider, no capacity), day 4 the pending request; see stubs/Trip.sql.
         Assert.Equal(DayTotals, Rows("DAY_TOTAL_LIVE"))
-        Assert.Equal({"1 BUS 2", "2 BUS 2", "2 VAN 3", "3 BUS 3", "4 BUS 1"}, Rows("DAY_VEHICLETYPE_TOTAL_LIVE"))
+        Assert.Equal({"1 BUS 2", "2 BUS 2", "2 VAN 3", "3 VAN 1", "4 BUS 1"}, Rows("DAY_VEHICLETYPE_TOTAL_LIVE"))
         Assert.Equal({"1 Athletics 1", "1 Field Trip 2", "2 Athletics 1", "2 Field Trip 1", "3 Field Trip 1", "4 Field Trip 1"}, _
             Rows("DAY_SCHEDULE_TOTAL_LIVE"))
         Assert.StartsWith("0 Calculate Completed in", Rows("EVENTS").Single())
