@@ -7,7 +7,7 @@ Imports System.Data.OleDb
 ''' type and by schedule, in the totals database. It also answers lookups for request details,
 ''' district contact and calendar notes.
 ''' </summary>
-Public Class DataLayer : Inherits Object : Implements IDisposable
+Public Class DataLayer : Implements IDisposable
 
     Private Const DEFAULT_INTERVAL As Integer = 180
     Private Const DATABASE_PROVIDER As String = "Provider=Microsoft.Jet.OLEDB.4.0;Data source="
@@ -84,7 +84,6 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
             Dim params(2) As OleDbParameter
             Dim transaction As OleDbTransaction
             Dim loop1 As Integer
-            Dim loop2 As Integer
             Dim dataReader As OleDbDataReader
 
             ' first clear tables for next run
@@ -111,7 +110,6 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
 
             ' calculate numbers based on trips
             _dbTrip.Open()
-            loop2 = 0
             ' This query returns one row per trip date and per assigned TRIPEMPLOYEES row, so a
             ' trip with two assigned rows adds 2 to the day total. A trip with no assigned
             ' employee still gives a row, with a null VEHTYPE. That row counts in the total and
@@ -182,7 +180,7 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
 
             Dim row As DataRow
             Dim numOfDrivers As Integer
-            Dim somethingBooleanman As Boolean
+            Dim calculateNumberOfDrivers As Boolean
             Dim altNumOfDrivers As Integer
             For Each row In dataSet.Tables(0).Rows
                 If Not IsDBNull(row("TRIPDATE")) Then
@@ -195,8 +193,8 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
                         altNumOfDrivers = 0
                         ' When CALCNUMDRIVERS is false, NUMTYPE is taken as the vehicle count, and
                         ' a null NUMTYPE counts as 0.
-                        somethingBooleanman = Convert.ToBoolean(row("CALCNUMDRIVERS"))
-                        If Not somethingBooleanman AndAlso Not IsDBNull(row("NUMTYPE")) Then
+                        calculateNumberOfDrivers = Convert.ToBoolean(row("CALCNUMDRIVERS"))
+                        If Not calculateNumberOfDrivers AndAlso Not IsDBNull(row("NUMTYPE")) Then
                             altNumOfDrivers = Convert.ToInt32(row("NUMTYPE"))
                         End If
                         ' The count columns must be non-null, because Convert.ToInt32 throws on
@@ -205,7 +203,7 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
                         ' alternate type.
                         numOfDrivers = Me.GetNumberOfDrivers(vehicleType, Convert.ToString(row("CAPACITY")), _
                         Convert.ToInt32(row("NUMSTUDENTS")), Convert.ToInt32(row("NUMADULTS")), Convert.ToString(row("ADDLTYPE")), _
-                        Convert.ToInt32(row("NUMADDL")), somethingBooleanman, altNumOfDrivers)
+                        Convert.ToInt32(row("NUMADDL")), calculateNumberOfDrivers, altNumOfDrivers)
                         params(0) = New OleDbParameter("@value", numOfDrivers)
 
                         ' inc total
@@ -340,7 +338,6 @@ Public Class DataLayer : Inherits Object : Implements IDisposable
             ' The connection closes only after the saved settings and the log entry, which both
             ' use it.
             _dbTotals.Close()
-            loop2 = Nothing
             row = Nothing
             dataSet = Nothing
             loop1 = Nothing
