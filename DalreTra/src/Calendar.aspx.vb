@@ -71,11 +71,11 @@ Public Class Calendar
 
             Select Case note.Severity
                 Case 3
-                    CType(e.Cell, WebControls.TableCell).BackColor = Tomato
+                    e.Cell.BackColor = Tomato
                 Case 2
-                    CType(e.Cell, WebControls.TableCell).BackColor = Yellow
+                    e.Cell.BackColor = Yellow
                 Case 1
-                    CType(e.Cell, WebControls.TableCell).BackColor = LightGreen
+                    e.Cell.BackColor = LightGreen
             End Select
 
             Dim table As New HtmlControls.HtmlTable
@@ -124,7 +124,7 @@ Public Class Calendar
             e.Cell.Controls.Clear()
             e.Cell.Controls.Add(table)
 
-            CType(e.Cell, WebControls.TableCell).ToolTip = note.ShortText
+            e.Cell.ToolTip = note.ShortText
         End If
     End Sub
 

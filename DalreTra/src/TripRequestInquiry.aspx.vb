@@ -78,7 +78,7 @@ Public Class TripRequestInquiry
     Private Sub btnSubmit_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnSubmit.Click
         Dim tr As TripDateTotaler.TripRequest
 
-        tr = CType(TripDateTotaler.TripRequest.GetTripRequestByRequestNumber(Int32.Parse(txtRequestNumber.Text)), TripDateTotaler.TripRequest)
+        tr = TripDateTotaler.TripRequest.GetTripRequestByRequestNumber(Int32.Parse(txtRequestNumber.Text))
 
         If tr Is Nothing Then
             lblMessage.Text = "No Trip Requests Found"

@@ -84,10 +84,9 @@ Public Class DalreTraService
         ' in motion so your service can do its work.
         Try
             _tot = New DalreTra.TripDateTotaler.TripDateTotaler
-            ' The value is converted through its string form, so it must parse as a date in the
-            ' current culture. If this fails, the run time stays at DateTime.MinValue and the
-            ' first tick runs the job.
-            _nextRunDateTime = CType(_tot.GetNextRunDate().ToString(), DateTime)
+            ' The saved setting must parse as a date in the current culture. If it does not, the
+            ' run time stays at DateTime.MinValue and the first tick runs the job.
+            _nextRunDateTime = _tot.GetNextRunDate()
         Catch ex As Exception
             EventLog.WriteEntry(ex.ToString, EventLogEntryType.Error)
         Finally
@@ -118,7 +117,7 @@ Public Class DalreTraService
                 Try
                     _tot = New DalreTra.TripDateTotaler.TripDateTotaler()
                     _tot.Start()
-                    _nextRunDateTime = CType(_tot.GetNextRunDate().ToString(), DateTime)
+                    _nextRunDateTime = _tot.GetNextRunDate()
                 Catch ex As Exception
                     EventLog.WriteEntry(ex.ToString, EventLogEntryType.Error)
                 Finally
