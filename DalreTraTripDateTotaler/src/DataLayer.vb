@@ -167,7 +167,7 @@ Public Class DataLayer : Implements IDisposable
             dataReader.Close()
             dataReader = Nothing
 
-            ' reset date for the next loop (assigned trips)
+            ' reset date for the next loop (unassigned trips)
             requestDate = New Date(year, month, day)
             Dim dataSet As DataSet
             ' Unassigned trips have no vehicle yet. The requested type TRIPS.TYPE stands in for
